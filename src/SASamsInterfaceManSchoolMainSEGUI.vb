@@ -101,7 +101,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                         ofdGetInterfaceFiles.InitialDirectory = ""
                         ofdGetInterfaceFiles.FileName = ""
                         ofdGetInterfaceFiles.ShowDialog()
-                        schoolFiles = ofdGetInterfaceFiles.FileNames
+                        schoolFiles = Array.ConvertAll(ofdGetInterfaceFiles.FileNames, Function(name) name.Replace("/", "\"))
                         Me.Show()
 
                         lbProcessingStatus.Text = "Please wait - busy importing interface files"

@@ -26,9 +26,9 @@ Public Class SASamsInterfaceManSchoolMainSEGUITests
         End Using
     End Sub
 
-    Private Shared Sub installHost(ByVal emisNumber As String)
+    Private Shared Sub installHost()
         If Directory.Exists(HostFolder) Then Directory.Delete(HostFolder, True)
-        run("sh", Repository + "/stubs/sasams-host.sh", HostFolder, emisNumber, "Cape   Town")
+        run("sh", Repository + "/stubs/sasams-host.sh", HostFolder, "700123456", "Cape   Town")
     End Sub
 
     ''' <summary>
@@ -78,7 +78,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUITests
 
     <Fact>
     Public Sub Import_CopiesTheValidFilesAndMergesTheErrorsFolder()
-        installHost("700123456")
+        installHost()
         Dim source As String = HostFolder + "/picked/receiving/"
         Dim valid() As String = {"Learners_700123456_Tx12_20260101_0001.xml", "Educators_700123456_Tx3_20260101_0002.xml"}
         Dim invalid() As String = {"Learners_70012345X_Tx12_20260101_0001.xml", "Learners_700123456_Tx12_2026011_0001.xml", "12345_700123456_Tx12_20260101_0001.xml"}
@@ -102,7 +102,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUITests
 
     <Fact>
     Public Sub Import_CancelledDialogImportsNothing()
-        installHost("700123456")
+        installHost()
         Assert.StartsWith("1) No files selected for import", import({"key", "Escape"}))
     End Sub
 
@@ -115,7 +115,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUITests
     <InlineData("rm ""$HOST""/Configuration/*", "1) Cannot find school configuration file")>
     <InlineData("echo '<sasams/>' > ""$HOST""/Configuration/*", "Missing configuration path for importing files")>
     Public Sub Import_ReportsABrokenInstallation(ByVal breakInstallation As String, ByVal message As String)
-        installHost("700123456")
+        installHost()
         run("bash", "-c", breakInstallation)
         Assert.Contains(message, import())
     End Sub

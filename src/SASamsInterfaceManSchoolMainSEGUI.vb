@@ -126,7 +126,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                             ' All selected files are judged by the folder of the first one, since
                             ' the dialog returns files from one folder. Files are copied only when
                             ' that folder ends in "\receiving". Otherwise the loop is skipped and
-                            ' invalidFilesDetected stays False.
+                            ' the files are reported as not imported.
                             If schoolFiles(0).Remove(schoolFiles(0).LastIndexOf("\")).EndsWith("\receiving") Then
                                 ' Validate file conventions of selected files
                                 Do While i < schoolFiles.Length
@@ -218,13 +218,21 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                                             ' copy overwrites an existing file of that name.
                                             fileSelection = interfaceFilesPath + schoolFiles(i).Substring(schoolFiles(i).LastIndexOf("\"))
 
-                                            My.Computer.FileSystem.CopyFile(schoolFiles(i), fileSelection, True)
+                                            Try
+                                                My.Computer.FileSystem.CopyFile(schoolFiles(i), fileSelection, True)
+                                            Catch
+                                                invalidFilesDetected = True
+                                                i = i + 1
+                                                Continue Do
+                                            End Try
 
                                             filesImported = filesImported + 1
                                             i = i + 1
                                         End If
                                     End If
                                 Loop
+                            Else
+                                invalidFilesDetected = True
                             End If
                         End If
 
@@ -234,9 +242,10 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                                 directorySchoolFilesReceiving = schoolFiles(0).Remove(schoolFiles(0).LastIndexOf("\"))
                                 ' This is the errors folder beside the source's receiving folder.
                                 ' C:\X\receiving\a.xml gives C:\X\errors, which is merged into the
-                                ' configured errors folder, overwriting files of the same name.
+                                ' configured errors folder, overwriting files of the same name, unless
+                                ' it is that folder.
                                 directorySchoolFilesReceiving = directorySchoolFilesReceiving.Remove(directorySchoolFilesReceiving.LastIndexOf("\")) + "\errors"
-                                If My.Computer.FileSystem.DirectoryExists(directorySchoolFilesReceiving) Then
+                                If My.Computer.FileSystem.DirectoryExists(directorySchoolFilesReceiving) And String.Compare(Path.GetFullPath(directorySchoolFilesReceiving), Path.GetFullPath(directorySchoolFilesProcessed), True) <> 0 Then
                                     My.Computer.FileSystem.CopyDirectory(directorySchoolFilesReceiving, directorySchoolFilesProcessed, True)
                                 End If
                             End If
@@ -360,12 +369,14 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
 
         ' The first file whose full path contains both the province name and the EMIS number is
         ' taken. When several match, the order GetFiles returns decides.
-        For Each fileName In My.Computer.FileSystem.GetFiles(configurationFilePath)
-            If fileName.Contains(directoryIndex) And fileName.Contains(emisNumber) Then
-                schoolConfigurationFile = fileName
-                Return ""
-            End If
-        Next
+        If My.Computer.FileSystem.DirectoryExists(configurationFilePath) Then
+            For Each fileName In My.Computer.FileSystem.GetFiles(configurationFilePath)
+                If fileName.Contains(directoryIndex) And fileName.Contains(emisNumber) Then
+                    schoolConfigurationFile = fileName
+                    Return ""
+                End If
+            Next
+        End If
         Return "1) Cannot find school configuration file" + vbNewLine + "2) Check whether SASAMS is correctly installed"
     End Function
 
@@ -391,8 +402,8 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
     End Function
 
     Private Function getAppSetting(ByVal group As String, ByVal key As String, ByVal def As String) As String
-        ' A missing value yields an empty string.
-        Return getAppRootKey.OpenSubKey(group, False).GetValue(key, "")
+        ' A missing key or value yields an empty string.
+        Return If(getAppRootKey()?.OpenSubKey(group, False)?.GetValue(key, ""), "")
     End Function
 
     Private Sub setAppSetting(ByVal group As String, ByVal key As String, ByVal value As String)

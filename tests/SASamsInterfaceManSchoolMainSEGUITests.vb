@@ -100,6 +100,18 @@ Public Class SASamsInterfaceManSchoolMainSEGUITests
         Assert.True(File.Exists(imported + "errors/error.xml"))
     End Sub
 
+    <Theory>
+    <InlineData("picked/sending")>
+    <InlineData("InterfaceFiles/receiving")>
+    Public Sub Import_ReportsFilesItDidNotCopy(ByVal folder As String)
+        installHost()
+        Dim name As String = HostFolder + "/" + folder + "/Learners_700123456_Tx12_20260101_0001.xml"
+        Directory.CreateDirectory(HostFolder + "/InterfaceFiles/errors")
+        Directory.CreateDirectory(Path.GetDirectoryName(name))
+        File.WriteAllText(name, "<file/>")
+        Assert.StartsWith("1) All/some invalid files were not imported", import({"type", """" + name + """"}, {"key", "Return"}))
+    End Sub
+
     <Fact>
     Public Sub Import_CancelledDialogImportsNothing()
         installHost()

@@ -82,10 +82,10 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                         End If
 
                         Dim i As Integer
-                        Dim schoolFile, databaseNameValue As String
-                        Dim intTx As String
+                        Dim schoolFile, eightDigitPart As String
+                        Dim txPart As String
                         Dim filesImported As Integer
-                        Dim schoolConfigurationNumberInt As Integer
+                        Dim numericValue As Integer
                         Dim invalidFilesDetected As Boolean
                         Dim directorySchoolFilesProcessed As String
 
@@ -140,53 +140,53 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                                         ' Integer throws, and the outer Catch rejects the file.
                                         ' The same holds for the Tx, eight-digit and four-digit
                                         ' parts below.
-                                        schoolConfigurationNumberInt = emisNumber
-                                        intTx = schoolFile.Substring(schoolFile.IndexOf("_Tx") + 3)
-                                        intTx = intTx.Remove(intTx.IndexOf("_"))
-                                        schoolConfigurationNumberInt = intTx
-                                        If schoolFile.Contains("_" + emisNumber + "_Tx" + intTx + "_") = False Then
+                                        numericValue = emisNumber
+                                        txPart = schoolFile.Substring(schoolFile.IndexOf("_Tx") + 3)
+                                        txPart = txPart.Remove(txPart.IndexOf("_"))
+                                        numericValue = txPart
+                                        If schoolFile.Contains("_" + emisNumber + "_Tx" + txPart + "_") = False Then
                                             invalidFilesDetected = True
                                             i = i + 1
                                             Continue Do
                                         Else
-                                            databaseNameValue = schoolFile.Remove(schoolFile.LastIndexOf("_"))
-                                            databaseNameValue = databaseNameValue.Substring(databaseNameValue.LastIndexOf("_") + 1)
-                                            schoolConfigurationNumberInt = databaseNameValue
-                                            If databaseNameValue.Length <> 8 Then
+                                            eightDigitPart = schoolFile.Remove(schoolFile.LastIndexOf("_"))
+                                            eightDigitPart = eightDigitPart.Substring(eightDigitPart.LastIndexOf("_") + 1)
+                                            numericValue = eightDigitPart
+                                            If eightDigitPart.Length <> 8 Then
                                                 invalidFilesDetected = True
                                                 i = i + 1
                                                 Continue Do
                                             Else
-                                                Dim schoolFilename As String
-                                                schoolFilename = schoolFile.Substring(schoolFile.LastIndexOf("_") + 1)
-                                                schoolFilename = schoolFilename.Remove(schoolFilename.IndexOf(".xml"))
-                                                schoolConfigurationNumberInt = schoolFilename
+                                                Dim fourDigitPart As String
+                                                fourDigitPart = schoolFile.Substring(schoolFile.LastIndexOf("_") + 1)
+                                                fourDigitPart = fourDigitPart.Remove(fourDigitPart.IndexOf(".xml"))
+                                                numericValue = fourDigitPart
 
-                                                If schoolFilename.Length <> 4 Then
+                                                If fourDigitPart.Length <> 4 Then
                                                     invalidFilesDetected = True
                                                     i = i + 1
                                                     Continue Do
                                                 Else
-                                                    If schoolFile.EndsWith("_" + emisNumber + "_Tx" + intTx + "_" + databaseNameValue + "_" + schoolFilename + ".xml") = False Then
+                                                    If schoolFile.EndsWith("_" + emisNumber + "_Tx" + txPart + "_" + eightDigitPart + "_" + fourDigitPart + ".xml") = False Then
                                                         invalidFilesDetected = True
                                                         i = i + 1
                                                         Continue Do
                                                     Else
-                                                        Dim no As String
+                                                        Dim prefix As String
                                                         ' The prefix is whatever precedes the matched tail,
                                                         ' "Learners" in the example.
-                                                        no = schoolFile.Remove(schoolFile.LastIndexOf("_" + emisNumber + "_Tx" + intTx + "_" + databaseNameValue + "_" + schoolFilename + ".xml"))
+                                                        prefix = schoolFile.Remove(schoolFile.LastIndexOf("_" + emisNumber + "_Tx" + txPart + "_" + eightDigitPart + "_" + fourDigitPart + ".xml"))
                                                         ' A prefix that converts to an Integer rejects the
                                                         ' file. A failed conversion is swallowed here and
                                                         ' the prefix must then also have no underscore.
                                                         Try
-                                                            schoolConfigurationNumberInt = no
+                                                            numericValue = prefix
                                                             invalidFilesDetected = True
                                                             i = i + 1
                                                             Continue Do
                                                         Catch
                                                         End Try
-                                                        If no.Contains("_") Then
+                                                        If prefix.Contains("_") Then
                                                             invalidFilesDetected = True
                                                             i = i + 1
                                                             Continue Do

@@ -87,11 +87,11 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                         Dim filesImported As Integer
                         Dim numericValue As Integer
                         Dim invalidFilesDetected As Boolean
-                        Dim directorySchoolFilesProcessed As String
+                        Dim directorySchoolFilesErrors As String
 
                         ' The errors path must be taken before interfaceFilesPath is repointed to
                         ' "\receiving" on the next line.
-                        directorySchoolFilesProcessed = interfaceFilesPath + "\errors"
+                        directorySchoolFilesErrors = interfaceFilesPath + "\errors"
                         interfaceFilesPath = interfaceFilesPath + "\receiving"
 
                         ' The form is hidden while the file dialog is open and shown again before
@@ -245,8 +245,8 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                                 ' configured errors folder, overwriting files of the same name, unless
                                 ' it is that folder.
                                 directorySchoolFilesReceiving = directorySchoolFilesReceiving.Remove(directorySchoolFilesReceiving.LastIndexOf("\")) + "\errors"
-                                If My.Computer.FileSystem.DirectoryExists(directorySchoolFilesReceiving) And String.Compare(Path.GetFullPath(directorySchoolFilesReceiving), Path.GetFullPath(directorySchoolFilesProcessed), True) <> 0 Then
-                                    My.Computer.FileSystem.CopyDirectory(directorySchoolFilesReceiving, directorySchoolFilesProcessed, True)
+                                If My.Computer.FileSystem.DirectoryExists(directorySchoolFilesReceiving) And String.Compare(Path.GetFullPath(directorySchoolFilesReceiving), Path.GetFullPath(directorySchoolFilesErrors), True) <> 0 Then
+                                    My.Computer.FileSystem.CopyDirectory(directorySchoolFilesReceiving, directorySchoolFilesErrors, True)
                                 End If
                             End If
                         End If

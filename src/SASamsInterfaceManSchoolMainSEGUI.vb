@@ -447,23 +447,23 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                                           ByVal databasePassword As String) As Boolean
 
         Dim Result As Boolean = False
-        Dim CreateTestTableCommand As OleDbCommand
+        Dim connectionTestCommand As OleDbCommand
 
         requestConnection(databasePath, databaseUserId, databasePassword)
-        CreateTestTableCommand = New OleDbCommand
+        connectionTestCommand = New OleDbCommand
 
         Try
-            CreateTestTableCommand.Connection = dbConnection
-            If CreateTestTableCommand.Connection.State <> ConnectionState.Open Then
-                CreateTestTableCommand.Connection.Open()
-                CreateTestTableCommand.Connection.Close()
+            connectionTestCommand.Connection = dbConnection
+            If connectionTestCommand.Connection.State <> ConnectionState.Open Then
+                connectionTestCommand.Connection.Open()
+                connectionTestCommand.Connection.Close()
                 Result = True
             End If
         Catch E As Exception
             Result = False
-            CreateTestTableCommand.Dispose()
+            connectionTestCommand.Dispose()
         End Try
-        CreateTestTableCommand.Dispose()
+        connectionTestCommand.Dispose()
 
         Return Result
 

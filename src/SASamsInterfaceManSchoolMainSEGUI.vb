@@ -208,7 +208,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
                                         i = i + 1
                                         Continue Do
                                     Else
-                                        If emisNumber.ToString = "" Then
+                                        If emisNumber = "" Then
                                             invalidFilesDetected = True
                                             i = i + 1
                                             Continue Do
@@ -387,9 +387,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
     End Sub
 
     Private Function getAppDataPath() As String
-        Dim asPath As String
-        asPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-        Return asPath + "\DepartmentOfBasicEducation\SASAMSInterface\SASAMSInterfaceSchool"
+        Return Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\DepartmentOfBasicEducation\SASAMSInterface\SASAMSInterfaceSchool"
     End Function
 
     Private Function getSysConfigPath() As String
@@ -397,8 +395,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUI
     End Function
 
     Private Function getExecutionPath() As String
-        Dim asm As String = System.Reflection.Assembly.GetExecutingAssembly().Location
-        Return Path.GetDirectoryName(asm)
+        Return Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
     End Function
 
     Private Function getAppSetting(ByVal group As String, ByVal key As String, ByVal def As String) As String

@@ -40,7 +40,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUITests
             form.Show()
             Dim answer As Task = Task.Run(Sub()
                                               If dialogAnswer.Length = 0 Then Return
-                                              run("timeout", "30", "xdotool", "search", "--sync", "--name", "Interface files to be imported selection")
+                                              run("timeout", "30", "xdotool", "search", "--sync", "--onlyvisible", "--name", "Interface files to be imported selection")
                                               For Each command As String() In dialogAnswer
                                                   run("xdotool", command)
                                               Next
@@ -59,7 +59,7 @@ Public Class SASamsInterfaceManSchoolMainSEGUITests
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using program As Process = Process.Start(start)
             Try
-                run("timeout", "60", "xdotool", "search", "--sync", "--name", Text.RegularExpressions.Regex.Escape(Title))
+                run("timeout", "60", "xdotool", "search", "--sync", "--onlyvisible", "--name", Text.RegularExpressions.Regex.Escape(Title))
                 Assert.False(program.HasExited)
             Finally
                 program.Kill()
